@@ -187,7 +187,7 @@ Public Class Connect
                         ' Only the exact stored text "False" selects the plain face. A missing
                         ' value or any other text gives the custom icon.
                         Dim customIconType As String = _
-                            GetSetting("PRIBEVO Outlook AddIn", "Application", _
+                            GetSetting("MIRES Outlook AddIn", "Application", _
                                        "GetCustomIcons", "True")
 
                         If (customIconType = "False") Then 'nur Text
@@ -386,14 +386,14 @@ Public Class Connect
 
         'Button zum Öffnen der Einstellungen:
 
-        showSettingsButton = GetSetting("PRIBEVO Outlook AddIn", "Application", _
+        showSettingsButton = GetSetting("MIRES Outlook AddIn", "Application", _
                                            "ShowSettingsButton", "True")
 
         DoRISSettingsButton.Visible = showSettingsButton
 
-        DocumentTypeDD = GetSetting("PRIBEVO Outlook AddIn", "Application", _
+        DocumentTypeDD = GetSetting("MIRES Outlook AddIn", "Application", _
                                        "DocumentType", "DD")
-        DocumentTypeDV = GetSetting("PRIBEVO Outlook AddIn", "Application", _
+        DocumentTypeDV = GetSetting("MIRES Outlook AddIn", "Application", _
                                        "DocumentTypeDV", "")
 
         ' An empty stored type falls back to "DD". hasDoc is set only on this path.
@@ -622,8 +622,15 @@ Public Class Connect
 
     End Sub
 
+    ''' <summary>
+    ''' Loads the settings and, when ShowLoginScreen is "True", shows the login screen and keeps
+    ''' its answer in loginRegistered.
+    ''' </summary>
     Private Sub signIn()
-
+        DoRISSettings.loadSettings(False, False)
+        If DoRISSettings.showLoginScreen = "True" Then
+            DoRISSettings.loginRegistered = showLoginScreen()
+        End If
     End Sub
 
 
