@@ -524,7 +524,7 @@ errorLabel:
                 newDocumentButton = Nothing
             End If
             If Not newDocumentMailButton Is Nothing Then
-                standardBar.Controls(newDocumentMailButton.Index).Delete()
+                newDocumentMailButton.Delete()
                 newDocumentMailButton = Nothing
             End If
 
@@ -533,15 +533,15 @@ errorLabel:
                 newProcessFileButton = Nothing
             End If
             If Not newProcessFileMailButton Is Nothing Then
-                standardBar.Controls(newProcessFileMailButton.Index).Delete()
-                newProcessFileButton = Nothing
+                newProcessFileMailButton.Delete()
+                newProcessFileMailButton = Nothing
             End If
             If Not addProcessFileButton Is Nothing Then
                 standardBar.Controls(addProcessFileButton.Index).Delete()
                 addProcessFileButton = Nothing
             End If
             If Not addProcessFileMailButton Is Nothing Then
-                standardBar.Controls(addProcessFileMailButton.Index).Delete()
+                addProcessFileMailButton.Delete()
                 addProcessFileMailButton = Nothing
             End If
 
