@@ -110,6 +110,13 @@ Public Class FilingTests
     End Sub
 
     <Test>
+    Public Sub OutlookFilesTheSelectedMailFromItsContextMenu()
+        Dim menu As CommandBar = StartOutlookWithMail().ShowItemContextMenu()
+        Assert.That(Click(menu, "Neues DoRIS Schriftstück").Messages, [Is].Empty)
+        Assert.That(NewRecords(1).Single()("DOKINH"), [Is].EqualTo("Anfrage Bauantrag Lindenstrasse 4"))
+    End Sub
+
+    <Test>
     Public Sub OpenedMailIsFiledFromItsInspector()
         Dim outlook As New Outlook.Application
         Start(outlook)

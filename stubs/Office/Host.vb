@@ -91,10 +91,11 @@ Friend Class HostWindow
 
     Private Sub ShowOutlook(ByVal outlook As Outlook.Application, ByVal mails As List(Of Outlook.MailItem))
         Dim explorer As Outlook.Explorer = outlook.ActiveExplorer()
-        Dim list As New ListView With {.Dock = DockStyle.Fill, .View = View.Details, .FullRowSelect = True}
+        Dim list As New ListView With {.Dock = DockStyle.Fill, .View = View.Details, .FullRowSelect = True, .HideSelection = False}
         list.Columns.Add("Betreff", 400)
         list.Columns.Add("Von", 200)
         list.Columns.Add("Erhalten", 150)
+        Dim items() As ListViewItem = mails.Select(Function(mail) New ListViewItem({mail.Subject, mail.SenderName, mail.ReceivedTime.ToString("g")}) With {.Tag = mail}).ToArray()
         Dim folders As New ComboBox With {.Dock = DockStyle.Top, .DropDownStyle = ComboBoxStyle.DropDownList}
         folders.Items.AddRange({explorer.Inbox.Name, explorer.Calendar.Name})
         folders.SelectedIndex = 0
@@ -102,9 +103,9 @@ Friend Class HostWindow
             Sub()
                 explorer.SwitchFolder(If(folders.SelectedIndex = 0, explorer.Inbox, explorer.Calendar))
                 list.Items.Clear()
-                If folders.SelectedIndex = 0 Then list.Items.AddRange(mails.Select(Function(mail) New ListViewItem({mail.Subject, mail.SenderName, mail.ReceivedTime.ToString("g")}) With {.Tag = mail}).ToArray())
+                If folders.SelectedIndex = 0 Then list.Items.AddRange(items)
             End Sub
-        list.Items.AddRange(mails.Select(Function(mail) New ListViewItem({mail.Subject, mail.SenderName, mail.ReceivedTime.ToString("g")}) With {.Tag = mail}).ToArray())
+        list.Items.AddRange(items)
         AddHandler list.SelectedIndexChanged, Sub() explorer.SelectItems(list.SelectedItems.Cast(Of ListViewItem).Select(Function(item) item.Tag).ToArray())
         AddHandler list.MouseUp, Sub(sender, e) If e.Button = MouseButtons.Right AndAlso list.SelectedItems.Count > 0 Then ShowPopup(outlook.ShowItemContextMenu(), list)
         AddHandler list.DoubleClick, Sub() If list.SelectedItems.Count = 1 Then ShowInspector(outlook, list.SelectedItems(0).Tag)
@@ -116,6 +117,7 @@ Friend Class HostWindow
         Dim menu As New MenuStrip
         menu.Items.Add(New ToolStripMenuItem("Extras", Nothing, options))
         Controls.Add(menu)
+        AddHandler Shown, Sub() explorer.CommandBars.Update()
     End Sub
 
     Private Sub ShowInspector(ByVal outlook As Outlook.Application, ByVal mail As Outlook.MailItem)
