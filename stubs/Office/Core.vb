@@ -18,8 +18,9 @@ Namespace Microsoft.Office.Core
 
         Public Event OnUpdate()
 
+        ''' <summary>Every application, explorer and inspector starts with a "Standard" bar.</summary>
         Public Sub New()
-            Add("Standard")
+            bars.Add(New CommandBar("Standard"))
         End Sub
 
         ''' <summary>A bar by its name or by its 1-based place.</summary>
@@ -37,13 +38,6 @@ Namespace Microsoft.Office.Core
                 Return bars.Count
             End Get
         End Property
-
-        ''' <summary>The host's own call: a new bar, such as a context menu.</summary>
-        Public Function Add(ByVal Name As String) As CommandBar
-            Dim bar As New CommandBar(Name)
-            bars.Add(bar)
-            Return bar
-        End Function
 
         ''' <summary>The host's own call, as after every change of what the user sees.</summary>
         Public Sub Update()
