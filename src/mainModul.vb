@@ -59,45 +59,40 @@ Module mainModul
     End Function
 
     Friend Function getSOAP1Client() As SOAP1.SOAP1Service
-        Try
-            Dim client As New SOAP1.SOAP1Service
-            setProxy(client)
-            Return client
-        Catch ex As Exception
-            MsgBox("Fehler beim Aufruf von SOAP" & vbNewLine & ex.Message, MsgBoxStyle.Critical, header)
-            Return Nothing
-        End Try
+        Return newClient(Of SOAP1.SOAP1Service)()
     End Function
 
     Friend Function getPluginClient() As PlugIn.PlugInService
+        Return newClient(Of PlugIn.PlugInService)()
+    End Function
+
+    ''' <summary>
+    ''' A new client with the proxy from the settings when ProxyAvailable is True; Nothing, after a
+    ''' message, when it can't be made.
+    ''' </summary>
+    Private Function newClient(Of T As {System.Web.Services.Protocols.HttpWebClientProtocol, New})() As T
         Try
-            Dim client As New PlugIn.PlugInService
-            setProxy(client)
+            Dim client As New T
+            If CBool(DoRISSettings.proxyAvailable) Then
+                Dim proxy As System.Net.WebProxy
+                If DoRISSettings.proxyURI <> "" Then
+                    proxy = New System.Net.WebProxy(DoRISSettings.proxyURI)
+                Else
+                    proxy = New System.Net.WebProxy(DoRISSettings.proxyAdress, CInt(DoRISSettings.proxyPort))
+                End If
+                If CBool(DoRISSettings.proxyWinAuth) Then
+                    proxy.UseDefaultCredentials = True
+                ElseIf CBool(DoRISSettings.proxyNetAuth) Then
+                    proxy.Credentials = New System.Net.NetworkCredential(DoRISSettings.proxyUsername, RndCrypt(DoRISSettings.proxyPasswordCod, "DoRIS/MIRES"), DoRISSettings.proxyDomain)
+                End If
+                client.Proxy = proxy
+            End If
             Return client
         Catch ex As Exception
             MsgBox("Fehler beim Aufruf von SOAP" & vbNewLine & ex.Message, MsgBoxStyle.Critical, header)
             Return Nothing
         End Try
     End Function
-
-    ''' <summary>
-    ''' Puts the proxy from the settings on a client when ProxyAvailable is True.
-    ''' </summary>
-    Private Sub setProxy(ByVal client As System.Web.Services.Protocols.HttpWebClientProtocol)
-        If Not CBool(DoRISSettings.proxyAvailable) Then Exit Sub
-        Dim proxy As System.Net.WebProxy
-        If DoRISSettings.proxyURI <> "" Then
-            proxy = New System.Net.WebProxy(DoRISSettings.proxyURI)
-        Else
-            proxy = New System.Net.WebProxy(DoRISSettings.proxyAdress, CInt(DoRISSettings.proxyPort))
-        End If
-        If CBool(DoRISSettings.proxyWinAuth) Then
-            proxy.UseDefaultCredentials = True
-        ElseIf CBool(DoRISSettings.proxyNetAuth) Then
-            proxy.Credentials = New System.Net.NetworkCredential(DoRISSettings.proxyUsername, RndCrypt(DoRISSettings.proxyPasswordCod, "DoRIS/MIRES"), DoRISSettings.proxyDomain)
-        End If
-        client.Proxy = proxy
-    End Sub
 
     ''' <summary>
     ''' Stores user name and password where DoRISSettings.loadSettings reads them.
