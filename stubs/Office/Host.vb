@@ -83,9 +83,9 @@ Friend Class HostWindow
         If TypeOf application Is Outlook.Application Then
             ShowOutlook(application, mails.ToList())
         Else
-            ShowBars(application.CommandBars, Me)
             Dim document As Object = If(application.Name = "Microsoft Word", application.ActiveDocument, If(application.Name = "Microsoft Excel", application.ActiveWorkbook, application.ActivePresentation))
             Controls.Add(New Label With {.Dock = DockStyle.Fill, .Text = document.FullName & If(document.Path = "", " (nicht gespeichert)", "")})
+            ShowBars(application.CommandBars, Me)
         End If
     End Sub
 
