@@ -157,14 +157,13 @@ Public Class Server
         Return If(values.Length = 0, {""}, values)
     End Function
 
-    Private Function AddRecord(ByVal record As Dictionary(Of String, String), ByVal file() As Byte) As Dictionary(Of String, String)
+    Private Sub AddRecord(ByVal record As Dictionary(Of String, String), ByVal file() As Byte)
         Dim archive As List(Of Dictionary(Of String, String)) = Tables("archive")
         record("ROWNUMBER") = (archive.Max(Function(row) CInt(row("ROWNUMBER"))) + 1).ToString
         archive.Add(record)
         If file IsNot Nothing Then Files(record("ROWNUMBER")) = file
         Console.WriteLine("  neuer Datensatz: " & String.Join("; ", record.Select(Function(field) field.Key & "=" & field.Value)) & If(file Is Nothing, "", "; Datei " & file.Length & " Bytes"))
-        Return record
-    End Function
+    End Sub
 
     ''' <summary>The file held under a ticket; the new-document page, if it came first, now makes its record.</summary>
     Private Sub Upload(ByVal ticket As String, ByVal file() As Byte)
