@@ -358,6 +358,7 @@ Public Class Connect
             ' opened.
             frmProp = New frmProperties()
             frmProp.ShowDialog()
+            frmProp.Dispose()
 
         Catch ex As System.Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, header)
@@ -454,8 +455,9 @@ Public Class Connect
             MsgBox("Fehler in Zeile " & Erl() & ": " & e.Message, MsgBoxStyle.Information, header)
             Return Nothing
         Finally
-            ' Each call builds its own dialog and drops it here, replacing the instance made
-            ' in OnConnection.
+            ' Each call builds its own dialog and disposes and drops it here, replacing the
+            ' instance made in OnConnection.
+            If Not frmFind Is Nothing Then frmFind.Dispose()
             frmFind = Nothing
 
         End Try

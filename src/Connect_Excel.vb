@@ -146,6 +146,7 @@ Friend Class Connect_Excel
                 sb = Nothing
                 Try
 673:                newDocumentButton = standardBar.Controls.Add(MsoControlType.msoControlButton)
+                    sb = newDocumentButton
                     ' Lets pending window messages run between the COM calls on the new control.
                     Application.DoEvents()
 674:                newDocumentButton.Caption = newDocumentCaption
@@ -168,6 +169,7 @@ Friend Class Connect_Excel
 
                     If sb IsNot Nothing Then
                         standardBar.Controls(sb.Index).Delete()
+                        newDocumentButton = Nothing
                     End If
                 End Try
             End If
@@ -183,6 +185,7 @@ Friend Class Connect_Excel
                 sb = Nothing
                 Try
 693:                newProcessFileButton = standardBar.Controls.Add(MsoControlType.msoControlButton)
+                    sb = newProcessFileButton
 694:                newProcessFileButton.Caption = newProcessCaption
 695:                newProcessFileButton.TooltipText = newProcessToolTip
 696:                newProcessFileButton.Enabled = True
@@ -197,6 +200,7 @@ Friend Class Connect_Excel
 
                     If Not sb Is Nothing Then
                         standardBar.Controls(sb.Index).Delete()
+                        newProcessFileButton = Nothing
                     End If
                 End Try
             End If
@@ -209,6 +213,7 @@ Friend Class Connect_Excel
                 sb = Nothing
                 Try
 710:                addProcessFileButton = standardBar.Controls.Add(MsoControlType.msoControlButton)
+                    sb = addProcessFileButton
 714:                addProcessFileButton.Caption = addProcessCaption
 715:                addProcessFileButton.TooltipText = addProcessToolTip
 716:                addProcessFileButton.Enabled = True
@@ -223,6 +228,7 @@ Friend Class Connect_Excel
 
                     If Not sb Is Nothing Then
                         standardBar.Controls(sb.Index).Delete()
+                        addProcessFileButton = Nothing
                     End If
 
                 End Try
@@ -232,9 +238,9 @@ Friend Class Connect_Excel
         End Try
 
         ' Runs after the Try for found and newly created buttons alike.
-        newDocumentButton.Tag = "DoRISNewDocument"
-        newProcessFileButton.Tag = "DorisNewProcess"
-        addProcessFileButton.Tag = "DorisAddProcess"
+        If Not newDocumentButton Is Nothing Then newDocumentButton.Tag = "DoRISNewDocument"
+        If Not newProcessFileButton Is Nothing Then newProcessFileButton.Tag = "DorisNewProcess"
+        If Not addProcessFileButton Is Nothing Then addProcessFileButton.Tag = "DorisAddProcess"
     End Sub
 
     ''' <summary>

@@ -80,7 +80,7 @@ Partial Class Connect_Outlook
 15:             If newDocumentMailButton Is Nothing Then
 17:                 newDocumentMailButton = tmpBar.Controls.Add(MsoControlType.msoControlButton)
 19:                 newDocumentMailButton.Caption = newDocumentCaption
-20:                 newDocumentMailButton.TooltipText = newDocumentCaption
+20:                 newDocumentMailButton.TooltipText = newDocumentToolTip
 21:                 newDocumentMailButton.Visible = DoRISSettings.hasDoc
 22:                 newDocumentMailButton.Style = Microsoft.Office.Core.MsoButtonStyle.msoButtonIconAndCaption
 23:                 newDocumentMailButton.FaceId = faceIdNewDoc
@@ -184,6 +184,7 @@ Partial Class Connect_Outlook
                     connectMain.showFrmProp()
                     Return False
 443:                End If
+                Return True
             Else
 444:                MsgBox("Es ist keine E-Mail ausgewählt", MsgBoxStyle.Critical, header)
             End If

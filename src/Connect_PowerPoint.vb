@@ -135,6 +135,7 @@ Friend Class Connect_PowerPoint
                 staticCommandBar = Nothing
                 Try
 673:                newDocumentButton = standardBar.Controls.Add(Core.MsoControlType.msoControlButton)
+                    staticCommandBar = newDocumentButton
                     ' Application.DoEvents lets pending window messages run between the COM
                     ' property calls on the new control.
                     Application.DoEvents()
@@ -156,6 +157,7 @@ Friend Class Connect_PowerPoint
                     MsgBox("Fehler in Zeile " & Erl() & ": " & excep.Message & vbNewLine, MsgBoxStyle.Information, header)
                     If Not staticCommandBar Is Nothing Then
                         standardBar.Controls(staticCommandBar.Index).Delete()
+                        newDocumentButton = Nothing
                     End If
                 End Try
             End If
@@ -166,6 +168,7 @@ Friend Class Connect_PowerPoint
                 staticCommandBar = Nothing
                 Try
 693:                newProcessFileButton = standardBar.Controls.Add(Core.MsoControlType.msoControlButton)
+                    staticCommandBar = newProcessFileButton
 694:                newProcessFileButton.Caption = newProcessCaption
 695:                newProcessFileButton.TooltipText = newProcessToolTip
 696:                newProcessFileButton.Enabled = True
@@ -177,6 +180,7 @@ Friend Class Connect_PowerPoint
                     MsgBox("Fehler in Zeile " & Erl() & ": " & excep.Message & vbNewLine, MsgBoxStyle.Information, header)
                     If Not staticCommandBar Is Nothing Then
                         standardBar.Controls(staticCommandBar.Index).Delete()
+                        newProcessFileButton = Nothing
                     End If
                 End Try
             End If
@@ -187,6 +191,7 @@ Friend Class Connect_PowerPoint
                 staticCommandBar = Nothing
                 Try
 710:                addProcessFileButton = standardBar.Controls.Add(Core.MsoControlType.msoControlButton)
+                    staticCommandBar = addProcessFileButton
 714:                addProcessFileButton.Caption = addProcessCaption
 715:                addProcessFileButton.TooltipText = addProcessToolTip
 716:                addProcessFileButton.Enabled = True
@@ -198,6 +203,7 @@ Friend Class Connect_PowerPoint
                     MsgBox("Fehler in Zeile " & Erl() & ": " & excep.Message & vbNewLine, MsgBoxStyle.Information, header)
                     If Not staticCommandBar Is Nothing Then
                         standardBar.Controls(staticCommandBar.Index).Delete()
+                        addProcessFileButton = Nothing
                     End If
                 End Try
             End If
@@ -206,10 +212,10 @@ Friend Class Connect_PowerPoint
         End Try
 
         ' The Tags are set again after every path, since later FindControl lookups rely on them.
-        ' This assumes all three fields are set by this point.
-        newDocumentButton.Tag = "DoRISNewDocument"
-        newProcessFileButton.Tag = "DorisNewProcess"
-        addProcessFileButton.Tag = "DorisAddProcess"
+        ' A field that a failed creation left Nothing is skipped.
+        If Not newDocumentButton Is Nothing Then newDocumentButton.Tag = "DoRISNewDocument"
+        If Not newProcessFileButton Is Nothing Then newProcessFileButton.Tag = "DorisNewProcess"
+        If Not addProcessFileButton Is Nothing Then addProcessFileButton.Tag = "DorisAddProcess"
     End Sub
 
     Friend Sub init(ByVal application As Object) Implements Connect_Interface.init

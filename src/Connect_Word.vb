@@ -29,6 +29,7 @@ Friend Class Connect_Word
 				newDocument = False
 				Exit Function
 			End If
+			Return True
 
 		Catch ex As Exception
 			MsgBox("Fehler in Zeile " & Erl() & ": " & ex.Message, MsgBoxStyle.Information, header)
@@ -119,6 +120,7 @@ Friend Class Connect_Word
 				Try
 673:
 					newDocumentButton = standardBar.Controls.Add(MsoControlType.msoControlButton)
+					ctlTmp = newDocumentButton
 685:
 					newDocumentButton.Tag = "DoRISNewDocument"
 676:
@@ -131,13 +133,16 @@ Friend Class Connect_Word
 					MsgBox("Fehler in Zeile " & Erl() & ": " & ex.Message & vbNewLine, MsgBoxStyle.Information, header)
 					If Not ctlTmp Is Nothing Then
 						standardBar.Controls(ctlTmp.Index).Delete()
+						newDocumentButton = Nothing
 					End If
 				End Try
 			End If
 
-			newDocumentButton.Caption = newDocumentCaption
-			newDocumentButton.TooltipText = newDocumentToolTip
-			newDocumentButton.FaceId = faceIdNewDoc
+			If Not newDocumentButton Is Nothing Then
+				newDocumentButton.Caption = newDocumentCaption
+				newDocumentButton.TooltipText = newDocumentToolTip
+				newDocumentButton.FaceId = faceIdNewDoc
+			End If
 
 			Try
 				newProcessFileButton = standardBar.FindControl(, , "DorisNewProcess", , )
@@ -149,6 +154,7 @@ Friend Class Connect_Word
 				Try
 693:
 					newProcessFileButton = standardBar.Controls.Add(MsoControlType.msoControlButton)
+					ctlTmp = newProcessFileButton
 696:
 					newProcessFileButton.Enabled = True
 697:
@@ -161,13 +167,16 @@ Friend Class Connect_Word
 					MsgBox("Fehler in Zeile " & Erl() & ": " & ex.Message & vbNewLine, MsgBoxStyle.Information, header)
 					If Not ctlTmp Is Nothing Then
 						standardBar.Controls(ctlTmp.Index).Delete()
+						newProcessFileButton = Nothing
 					End If
 				End Try
 			End If
 
-			newProcessFileButton.Caption = newProcessCaption
-			newProcessFileButton.TooltipText = newProcessToolTip
-			newProcessFileButton.FaceId = faceIdNewProc
+			If Not newProcessFileButton Is Nothing Then
+				newProcessFileButton.Caption = newProcessCaption
+				newProcessFileButton.TooltipText = newProcessToolTip
+				newProcessFileButton.FaceId = faceIdNewProc
+			End If
 
 			Try
 				addProcessFileButton = standardBar.FindControl(, , "DorisAddProcess", , )
@@ -179,6 +188,7 @@ Friend Class Connect_Word
 				Try
 710:
 					addProcessFileButton = standardBar.Controls.Add(MsoControlType.msoControlButton)
+					ctlTmp = addProcessFileButton
 716:
 					addProcessFileButton.Enabled = True
 717:
@@ -191,20 +201,23 @@ Friend Class Connect_Word
 					MsgBox("Fehler in Zeile " & Erl() & ": " & ex.Message & vbNewLine, MsgBoxStyle.Information, header)
 					If Not ctlTmp Is Nothing Then
 						standardBar.Controls(ctlTmp.Index).Delete()
+						addProcessFileButton = Nothing
 					End If
 				End Try
 			End If
-			addProcessFileButton.Caption = addProcessCaption
-			addProcessFileButton.TooltipText = addProcessToolTip
-			addProcessFileButton.FaceId = faceIdAddProc
+			If Not addProcessFileButton Is Nothing Then
+				addProcessFileButton.Caption = addProcessCaption
+				addProcessFileButton.TooltipText = addProcessToolTip
+				addProcessFileButton.FaceId = faceIdAddProc
+			End If
 
 		Catch ex As System.Exception
 			MsgBox("Fehler in Zeile " & Erl() & ": " & ex.Message & vbNewLine, MsgBoxStyle.Information, header)
 		End Try
 
-		newDocumentButton.Tag = "DoRISNewDocument"
-		newProcessFileButton.Tag = "DorisNewProcess"
-		addProcessFileButton.Tag = "DorisAddProcess"
+		If Not newDocumentButton Is Nothing Then newDocumentButton.Tag = "DoRISNewDocument"
+		If Not newProcessFileButton Is Nothing Then newProcessFileButton.Tag = "DorisNewProcess"
+		If Not addProcessFileButton Is Nothing Then addProcessFileButton.Tag = "DorisAddProcess"
 	End Sub
 
 	Friend Sub init(ByVal application As Object) Implements Connect_Interface.init

@@ -180,7 +180,7 @@ Module DoRISSettings
             SOAP1.Url = newURI & "services/SOAP1"
             eachPropertyRes = SOAP1.getQueryResult(user, Password, query, fields, 0, 10)
 
-            If eachPropertyRes.Length < 2 Then
+            If eachPropertyRes.Length < 3 Then
                 MsgBox("Fehler beim Laden der Benutzereinstellungen" & vbNewLine & _
                        "in der Abfrage:" & query & vbNewLine & _
                        "Korrigieren Sie die Verbindungsinformation, oder laden Sie die Benutzereinstellungen über die Schaltfläche ""Benutzereinstellungen laden"" erneut.", MsgBoxStyle.Information, header)
@@ -260,7 +260,7 @@ Module DoRISSettings
 
         If eachElementRes.Length < 2 Then
             MsgBox("Fehler beim Laden der DoRIS Settings" & vbNewLine & "Abfrage:" & query, MsgBoxStyle.Information, header)
-            Return 0
+            Return -1
         End If
 
         For i As Integer = 0 To eachElementRes.Length - 1 Step +2
@@ -275,6 +275,8 @@ Module DoRISSettings
         & userRefId & "; )"
 
         eachElementRes = SOAP1.getQueryResult(user, Password, query, fields, 0, 10)
+        ' No view of the user or their function: the view in the settings stays.
+        If eachElementRes.Length < 4 Then Return 0
 
         elementids = ""
         elementValues = ""

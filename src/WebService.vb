@@ -134,6 +134,7 @@ Class WebService
             Catch ex As Exception
 
             End Try
+            result = True
 
         Catch exc As Exception
             MsgBox("Fehler : " & exc.Message)
@@ -148,13 +149,13 @@ Class WebService
         newProcessInfo.WindowStyle = ProcessWindowStyle.Normal
         newProcess.StartInfo = newProcessInfo
         newProcess.Start()
+        newProcess.Dispose()
     End Sub
 
 
     Friend Function addNewDocumentBrowser(ByVal WebBrowser1 As System.Windows.Forms.WebBrowser, ByVal DocValues As Hashtable, ByVal FileName As String) As String
         Dim msg As String = ""
         Dim PlugInProxy As DoRISOutlookAddIn.PlugIn.PlugInService = getPluginClient()
-        Dim enc As System.Text.Encoding = System.Text.Encoding.Default
         Dim link As String = ""
         Try
             If PlugInProxy Is Nothing Then
@@ -173,19 +174,13 @@ Class WebService
                     Return msg
                 End If
 
-                Dim FileContents As String = ""
-
-                Using Reader As New System.IO.StreamReader(FileName, System.Text.Encoding.Default)
-                    If Not Reader.EndOfStream Then
-                        FileContents = Reader.ReadToEnd
-                    End If
-                End Using
+                Dim FileContents() As Byte = System.IO.File.ReadAllBytes(FileName)
 
                 link = getURLSOAP(Me.RootURL)
                 link = link & "services/PlugIn?wsdl"
                 PlugInProxy.Url() = link
 
-                Debug.Print(PlugInProxy.uploadFile(SoapTicketId, FileName, enc.GetBytes(FileContents)))
+                Debug.Print(PlugInProxy.uploadFile(SoapTicketId, FileName, FileContents))
             End If
         Catch ex As Exception
             msg = ex.Message & vbCrLf & link & vbCrLf & ex.StackTrace
@@ -211,11 +206,10 @@ Class WebService
     Friend Function addNewDocumentToProcessFile(ByVal WebBrowser1 As System.Windows.Forms.WebBrowser, ByVal DocValues As Hashtable, ByVal FileName As String, ByVal WFvalues As Hashtable) As String
         Dim WebClientProxy As DoRISOutlookAddIn.SOAP1.SOAP1Service = getSOAP1Client()
         Dim SoapTicketId As String = ""
-        Dim FileContents As String = ""
+        Dim FileContents() As Byte
         Dim PlugInProxy As DoRISOutlookAddIn.PlugIn.PlugInService = getPluginClient()
         Dim parameters As New System.Text.StringBuilder
         Dim GUIDNewDoc As String = GetGUID()
-        Dim enc As System.Text.Encoding = System.Text.Encoding.Default
         Dim msg As String = ""
         Try
             If PlugInProxy Is Nothing Then
@@ -331,15 +325,11 @@ Class WebService
                 Return msg
             End If
 
-            Using Reader As New System.IO.StreamReader(FileName, System.Text.Encoding.Default)
-                If Not Reader.EndOfStream Then
-                    FileContents = Reader.ReadToEnd
-                End If
-            End Using
+            FileContents = System.IO.File.ReadAllBytes(FileName)
             link = getURLSOAP(Me.RootURL)
             link = link & "services/PlugIn?wsdl"
             PlugInProxy.Url() = link
-            Debug.Print(PlugInProxy.uploadFile(SoapTicketId, FileName, enc.GetBytes(FileContents)))
+            Debug.Print(PlugInProxy.uploadFile(SoapTicketId, FileName, FileContents))
 
             Try
                 Dim ret As String()
@@ -371,7 +361,6 @@ Class WebService
         Dim result As String = ""
         Dim NewFileValues As New Hashtable
         Dim GUIDNewDoc As String = GetGUID()
-        Dim enc As System.Text.Encoding = System.Text.Encoding.Default
         Try
             If DocValues Is Nothing Then
                 Return ""
@@ -495,7 +484,7 @@ Class WebService
             AddIfNotContains(NewFileValues, "PAPERJN", "N")
             AddIfNotContains(NewFileValues, "RASTSCJN", "N")
 
-            WebClientProxy.Url = Me.RootURL & "services/SOAP1"
+            WebClientProxy.Url = getURLSOAP(Me.RootURL) & "services/SOAP1"
             Dim archiveName As String = archiveOriginalName
             Dim columnName As String = columnOriginalName
 
@@ -517,20 +506,14 @@ Class WebService
                 End If
             Next
 
-            Dim FileContents As String = ""
-
-            Using Reader As New System.IO.StreamReader(FileName, System.Text.Encoding.Default)
-                If Not Reader.EndOfStream Then
-                    FileContents = Reader.ReadToEnd
-                End If
-            End Using
+            Dim FileContents() As Byte = System.IO.File.ReadAllBytes(FileName)
 
             Dim keyArray((NewFileValues.Count - 1)) As String
             Dim valueArray((NewFileValues.Count - 1)) As String
             NewFileValues.Keys.CopyTo(keyArray, 0)
             NewFileValues.Values.CopyTo(valueArray, 0)
 
-            WebClientProxy.addNewFile(DoRISSettings.UserName, DoRISSettings.DecPwd, keyArray, valueArray, archiveName, columnName, FileName, enc.GetBytes(FileContents))
+            WebClientProxy.addNewFile(DoRISSettings.UserName, DoRISSettings.DecPwd, keyArray, valueArray, archiveName, columnName, FileName, FileContents)
 
             Dim newQuery As String
             If DocValues("GUID") <> "" Then
@@ -604,7 +587,7 @@ Class WebService
             If docGuid.Trim <> "" Then
                 AddIfNotContains(WfValues, "VDOCS", docGuid)
             End If
-            WebClientProxy.Url = Me.RootURL & "services/SOAP1"
+            WebClientProxy.Url = getURLSOAP(Me.RootURL) & "services/SOAP1"
 
             Dim keyArray((WfValues.Count - 1)) As String
             Dim valueArray((WfValues.Count - 1)) As String
@@ -749,7 +732,7 @@ Class WebService
     Friend Function createNewDocument(ByVal WebBrowser1 As System.Windows.Forms.WebBrowser, ByVal DocValues As Hashtable, ByVal WFvalues As Hashtable, ByVal FileName As String) As String()
         Dim WebClientProxy As DoRISOutlookAddIn.SOAP1.SOAP1Service = getSOAP1Client()
         Dim rowAndGuid As String = ""
-        Dim FileContents As String = ""
+        Dim FileContents() As Byte
         Dim returnArray(1) As String
         Dim I As Integer
         returnArray(0) = -1
@@ -824,9 +807,8 @@ Class WebService
             AddOverride(DocValues, "FREIANNA", CStr(WFvalues("FREIANNA")))
             AddOverride(DocValues, "FREIDNAM", CStr(WFvalues("FREIDNAM")))
     
-            WebClientProxy.Url = Me.RootURL & "services/SOAP1"
+            WebClientProxy.Url = getURLSOAP(Me.RootURL) & "services/SOAP1"
 
-            Dim enc As System.Text.Encoding = System.Text.Encoding.Default
             Dim archiveName As String = archiveOriginalName
             Dim columnName As String = columnOriginalName
 
@@ -848,18 +830,14 @@ Class WebService
                 End If
             Next
 
-            Using Reader As New System.IO.StreamReader(FileName, System.Text.Encoding.Default)
-                If Not Reader.EndOfStream Then
-                    FileContents = Reader.ReadToEnd
-                End If
-            End Using
+            FileContents = System.IO.File.ReadAllBytes(FileName)
 
             Dim keyArray((DocValues.Count - 1)) As String
             Dim valueArray((DocValues.Count - 1)) As String
             DocValues.Keys.CopyTo(keyArray, 0)
             DocValues.Values.CopyTo(valueArray, 0)
 
-            If WebClientProxy.addNewFile(DoRISSettings.UserName, DoRISSettings.DecPwd, keyArray, valueArray, archiveName, columnName, FileName, enc.GetBytes(FileContents)) Then
+            If WebClientProxy.addNewFile(DoRISSettings.UserName, DoRISSettings.DecPwd, keyArray, valueArray, archiveName, columnName, FileName, FileContents) Then
                 Dim newQuery As String = "  guid :" & NewGuid & ";"
                 Dim fieldNames(0) As String
                 fieldNames(0) = "rownumber"
@@ -1080,7 +1058,7 @@ Class WebService
             resp = req.GetResponse()
 
 
-            Dim sr As New System.IO.StreamReader(resp.GetResponseStream(), System.Text.Encoding.UTF7)
+            Dim sr As New System.IO.StreamReader(resp.GetResponseStream(), System.Text.Encoding.UTF8)
 
             Dim RetString As String
             RetString = sr.ReadToEnd()

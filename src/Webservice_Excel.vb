@@ -48,6 +48,8 @@
                     Return True
                 End If
 
+            ElseIf Not activeDocument.Saved Then
+                activeDocument.Save()
             End If
 28:         Cursor.Current = Cursors.WaitCursor
 29:         ws.setUser(DoRISSettings.UserName)
@@ -131,6 +133,8 @@
                 Return True
             End If
 
+        ElseIf Not activeDocument.Saved Then
+            activeDocument.Save()
         End If
 
         Try
@@ -201,6 +205,8 @@
                     Return True
                 End If
 
+            ElseIf Not activeDocument.Saved Then
+                activeDocument.Save()
             End If
 808:        Cursor.Current = Cursors.WaitCursor
 809:        ws.setUser(DoRISSettings.UserName)
@@ -261,7 +267,7 @@
             ' Dates are sent as day.month.year strings, e.g. 5 March becomes "05.03." followed by
             ' the year.
             newFolderData.Add("URHEBAM", Now.ToString("dd.MM.yyyy"))
-            newFolderData.Add("URHEBNAM", DoRISSettings.UserName)
+            newFolderData.Add("URHEBNAM", DoRISSettings.UserLongName)
             newFolderData.Add("ERFAM", Now.ToString("dd.MM.yyyy"))
 860:        retdoc = ws.createNewProcessFile(webBrowserMain, newFolderData, guid, guidDocument, processFileID_)
             ' Creating the case file must return a numeric ID. Any other reply, even an empty one,

@@ -18,7 +18,7 @@ Friend Class Webservice_Outlook
         End If
     End Sub
     ''' <summary>
-    ''' The .msg path differs from the created .tmp file only by its extension.
+    ''' The .msg path differs from the unique .tmp name only by its extension.
     ''' </summary>
     Friend Function init() As Boolean
         Try
@@ -215,6 +215,8 @@ Friend Class Webservice_Outlook
         Dim ret As String = ""
         Try
             ret = System.IO.Path.GetTempFileName()
+            ' Only the unique name is used, with .msg for .tmp, so the empty file it made goes.
+            System.IO.File.Delete(ret)
 
         Catch ex As Exception
             MsgBox("Fehler in Zeile 653:" & ex.Message, MsgBoxStyle.Information, header)
@@ -328,7 +330,7 @@ Friend Class Webservice_Outlook
             values.Add("FREIDNAM", "Vorgang")
             values.Add("ACCESS", DoRISSettings.UserName)
             ' For the case file the creator is the current user, not the mail sender.
-            values.Add("URHEBNAM", DoRISSettings.UserName)
+            values.Add("URHEBNAM", DoRISSettings.UserLongName)
             values.Add("ERFAM", Now.ToString("dd.MM.yyyy"))
 
 860:        retval = mywebservice.createNewProcessFile(mainModul.webBrowserMain, values, newGUID, uniqueGUID, rownumberProcessFile)

@@ -62,6 +62,8 @@ Friend Class Webservice_PowerPoint
                     Return True
                 End If
 
+            ElseIf Not activeDocument.Saved Then
+                activeDocument.Save()
             End If
 
 28:         Cursor.Current = Cursors.WaitCursor
@@ -83,8 +85,8 @@ Friend Class Webservice_PowerPoint
             End Try
 
 37:         tmpFileName = System.IO.Path.GetTempPath & activeDocument.Name
-            ' The upload reads a copy taken from FullName, the saved file on disk, so edits made
-            ' after the last save are not sent. GetTempPath ends with a separator, so "Plan.pptx"
+            ' The upload reads a copy taken from FullName, the file on disk, which holds the edits
+            ' since they were saved above. GetTempPath ends with a separator, so "Plan.pptx"
             ' becomes the temp folder plus "Plan.pptx".
             FileCopy(activeDocument.FullName, tmpFileName)
 
@@ -157,6 +159,8 @@ Friend Class Webservice_PowerPoint
                 Return True
             End If
 
+        ElseIf Not activeDocument.Saved Then
+            activeDocument.Save()
         End If
 
         Try
@@ -247,6 +251,8 @@ Friend Class Webservice_PowerPoint
                     Return True
                 End If
 
+            ElseIf Not activeDocument.Saved Then
+                activeDocument.Save()
             End If
 
 808:        Cursor.Current = Cursors.WaitCursor
@@ -324,7 +330,7 @@ Friend Class Webservice_PowerPoint
             ' Both dates use the dd.MM.yyyy pattern, with a two-digit day and month and a
             ' four-digit year.
             valuesWV.Add("URHEBAM", Now.ToString("dd.MM.yyyy"))
-            valuesWV.Add("URHEBNAM", DoRISSettings.UserName)
+            valuesWV.Add("URHEBNAM", DoRISSettings.UserLongName)
 
             valuesWV.Add("ERFAM", Now.ToString("dd.MM.yyyy"))
 

@@ -66,6 +66,8 @@ Friend Class Webservice_Word
                     MsgBox("Dokument wurde noch nicht gespeichert und kann daher nicht in DoRIS übernommen werden.", MsgBoxStyle.Information, mainModul.header)
                     Return True
                 End If
+            ElseIf Not activeDocument.Saved Then
+                activeDocument.Save()
             End If
 
 28:         Cursor.Current = Cursors.WaitCursor
@@ -86,8 +88,8 @@ Friend Class Webservice_Word
             End Try
 
 37:         tmpFileName = Path.GetTempPath() & activeDocument.Name
-            ' The upload is a copy of the file on disk, so edits made since the last save are not
-            ' sent. The copy keeps the document's own name, so documents with the same name share
+            ' The upload is a copy of the file on disk, which holds the edits since they were saved
+            ' above. The copy keeps the document's own name, so documents with the same name share
             ' one temp path.
             FileCopy(activeDocument.FullName, tmpFileName)
 
@@ -154,6 +156,8 @@ Friend Class Webservice_Word
                 MsgBox("Dokument wurde noch nicht gespeichert und kann daher nicht in DoRIS übernommen werden.", MsgBoxStyle.Information, mainModul.header)
                 Return True
             End If
+        ElseIf Not activeDocument.Saved Then
+            activeDocument.Save()
         End If
         Try
 
@@ -231,6 +235,8 @@ Friend Class Webservice_Word
                     MsgBox("Dokument wurde noch nicht gespeichert und kann daher nicht in DoRIS übernommen werden.", MsgBoxStyle.Information, mainModul.header)
                     Return True
                 End If
+            ElseIf Not activeDocument.Saved Then
+                activeDocument.Save()
             End If
 
 808:        Cursor.Current = Cursors.WaitCursor
@@ -302,7 +308,7 @@ Friend Class Webservice_Word
             NewValues.Add("ACCESS", DoRISSettings.UserName)
             ' Dates are sent as day.month.four-digit-year.
             NewValues.Add("URHEBAM", Now.ToString("dd.MM.yyyy"))
-            NewValues.Add("URHEBNAM", DoRISSettings.UserName)
+            NewValues.Add("URHEBNAM", DoRISSettings.UserLongName)
             NewValues.Add("ERFAM", Now.ToString("dd.MM.yyyy"))
 
 860:        ErrStr = Ws.createNewProcessFile(mainModul.webBrowserMain, NewValues, freiID, GUID, fileID)

@@ -79,8 +79,9 @@ Public Class FilingTests
         Assert.That(FileText(document), [Is].EqualTo(Mail().Source))
     End Sub
 
-    <Test>
-    Public Sub OutlookFilesTheSelectedMailInANewCaseFile()
+    <TestCase(""), TestCase("af/jsp/doristable.jsp?View=Main")>
+    Public Sub OutlookFilesTheSelectedMailInANewCaseFile(ByVal page As String)
+        Setting("URL", url & page)
         Dim bar As CommandBar = StartOutlookWithMail().ActiveExplorer().CommandBars("Standard")
         Assert.That(Click(bar, "Neuer DoRIS Vorgang").Messages, [Is].Empty)
         Dim records As List(Of Dictionary(Of String, String)) = NewRecords(2)
@@ -131,6 +132,20 @@ Public Class FilingTests
         Return application
     End Function
 
+    Private Shared ReadOnly DocumentButtons() As String = {"Neues DoRIS Schriftstück", "Neuer DoRIS Vorgang", "Neues DoRIS Schriftstück in DoRIS Vorgang"}
+
+    Private Shared Sub ChooseCaseFile1(ByVal form As Form)
+        Dim grid As DataGridView = form.Controls("DataGridView1")
+        grid.CurrentCell = grid.Rows.Cast(Of DataGridViewRow).Single(Function(gridRow) gridRow.Cells("ROWNUMBER").Value = "1").Cells(0)
+        Dialogs.Click(form, "ButtonOK")
+    End Sub
+
+    ''' <summary>Files the active document with a button, into case file 1 where one is asked for; the new document's record.</summary>
+    Private Function FileActiveDocument(ByVal application As Object, ByVal caption As String) As Dictionary(Of String, String)
+        Assert.That(Click(application.CommandBars("Standard"), caption, AddressOf ChooseCaseFile1).Messages, [Is].Empty)
+        Return NewRecords(If(caption = "Neuer DoRIS Vorgang", 2, 1)).Single(Function(record) server.Files.ContainsKey(record("ROWNUMBER")))
+    End Function
+
     Private Shared Function SavedFile(ByVal name As String) As String
         Dim file As String = IO.Path.Combine(IO.Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "Ablage")).FullName, name)
         IO.File.WriteAllText(file, "Inhalt von " & name)
@@ -158,28 +173,53 @@ Public Class FilingTests
     <TestCase("Word", "Bauantrag.docx"), TestCase("Excel", "Kostenaufstellung.xlsx"), TestCase("PowerPoint", "Vortrag.pptx")>
     Public Sub DocumentHostFilesTheActiveDocumentIntoAChosenCaseFile(ByVal applicationType As String, ByVal name As String)
         Dim application As Object = StartDocumentHost(applicationType, SavedFile(name))
-        Click(application.CommandBars("Standard"), "Neues DoRIS Schriftstück in DoRIS Vorgang",
-            Sub(form)
-                Dim grid As DataGridView = form.Controls("DataGridView1")
-                grid.CurrentCell = grid.Rows.Cast(Of DataGridViewRow).Single(Function(gridRow) gridRow.Cells("ROWNUMBER").Value = "1").Cells(0)
-                Dialogs.Click(form, "ButtonOK")
-            End Sub)
+        Click(application.CommandBars("Standard"), "Neues DoRIS Schriftstück in DoRIS Vorgang", AddressOf ChooseCaseFile1)
         Dim document As Dictionary(Of String, String) = NewRecords(1).Single()
         Assert.That({FileText(document), document("AKTEINH"), Row("1")("VDOCS")}, [Is].EqualTo({"Inhalt von " & name, "Bauantrag Lindenstrasse 4", document("GUID")}))
     End Sub
 
     <Test>
-    Public Sub LoadingTheUserSettingsFetchesThemFromTheServer()
+    Public Sub DocumentHostFilesABinaryFileByteForByte(<ValueSource(NameOf(DocumentButtons))> ByVal caption As String)
+        ' A PDF's first two lines: its version, then the marker of binary content.
+        Dim pdf() As Byte = {&H25, &H50, &H44, &H46, &H2D, &H31, &H2E, &H34, &HA, &H25, &HE2, &HE3, &HCF, &HD3, &HA}
+        Dim file As String = SavedFile("Scan.pdf")
+        IO.File.WriteAllBytes(file, pdf)
+        Assert.That(server.Files(FileActiveDocument(StartDocumentHost("Word", file), caption)("ROWNUMBER")), [Is].EqualTo(pdf))
+    End Sub
+
+    <Test>
+    Public Sub DocumentHostFilesTheEditsNotYetSaved(<Values("Word", "Excel", "PowerPoint")> ByVal applicationType As String, <ValueSource(NameOf(DocumentButtons))> ByVal caption As String)
+        Dim application As Object = StartDocumentHost(applicationType, SavedFile("Entwurf.txt"))
+        CallByName(application, If(applicationType = "Word", "ActiveDocument", If(applicationType = "Excel", "ActiveWorkbook", "ActivePresentation")), CallType.Get).UnsavedText = "Entwurf, zuletzt geaendert"
+        Assert.That(FileText(FileActiveDocument(application, caption)), [Is].EqualTo("Entwurf, zuletzt geaendert"))
+    End Sub
+
+    ''' <summary>Opens the settings dialog and loads the user's settings from the server; the messages on the way.</summary>
+    Private Shared Function LoadUserSettings(ByVal user As String, ByVal password As String) As List(Of String)
         Dim application As Object = StartDocumentHost("Word", SavedFile("Bauantrag.docx"))
-        Dim dialogs As Dialogs = Click(application.CommandBars("Standard"), "DoRIS Add-In Settings",
+        Return Click(application.CommandBars("Standard"), "DoRIS Add-In Settings",
             Sub(form)
-                Dialogs.Type(form, "TextBoxUser", "schmidt")
-                Dialogs.Type(form, "TextBoxPassword", "passwort")
+                Dialogs.Type(form, "TextBoxUser", user)
+                Dialogs.Type(form, "TextBoxPassword", password)
                 Dialogs.Click(form, "ButtonLoadUserSettings")
-            End Sub)
-        Assert.That(dialogs.Messages, [Is].Empty)
+            End Sub).Messages
+    End Function
+
+    <Test>
+    Public Sub LoadingTheUserSettingsFetchesThemFromTheServer()
+        Assert.That(LoadUserSettings("schmidt", "passwort"), [Is].Empty)
         Assert.That({"UserName", "UserRefId", "UserGroup", "FunctionRefId", "wfRow", "wfCaption", "wfOrder", "wfSize"}.Select(Function(key) GetSetting("MIRES Outlook AddIn", "Application", key)),
                     [Is].EqualTo({"schmidt", "102", "SB", "11", "ERFAM,AKTEINH,GZAKTE,ROWNUMBER", "Datum,Vorgangsinhalt,GZ,Rownumber", "URHEBAM", "1150,3590,1150,1150"}))
+    End Sub
+
+    <Test>
+    Public Sub LoadingTheUserSettingsOfAUserWithoutAViewKeepsTheDefaultView()
+        SyncLock server.Tables
+            server.Tables("userselements").RemoveAll(Function(row) row("functionrefid") = "12")
+        End SyncLock
+        Assert.That(LoadUserSettings("weber", "weber1"), [Is].Empty)
+        DoRISSettings.loadSettings(False, False)
+        Assert.That({DoRISSettings.userRefId, DoRISSettings.FunctionRefId, DoRISSettings.wfRow}, [Is].EqualTo({"103", "12", "ERFAM,AKTEINH,VSTATUS,URHEBNAM,GZAKTE,ROWNUMBER"}))
     End Sub
 
     <Test>

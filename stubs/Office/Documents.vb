@@ -39,8 +39,20 @@ Namespace OfficeHost
             End Get
         End Property
 
-        ''' <summary>A never saved document stays unsaved, as when its Save As dialog is cancelled.</summary>
+        ''' <summary>What was typed since the last save; Nothing while there is none.</summary>
+        Public Property UnsavedText() As String
+
+        Public ReadOnly Property Saved() As Boolean
+            Get
+                Return UnsavedText Is Nothing
+            End Get
+        End Property
+
+        ''' <summary>Writes what was typed to the file. A never saved document stays unsaved, as when its Save As dialog is cancelled.</summary>
         Public Sub Save()
+            If Path = "" OrElse Saved Then Exit Sub
+            IO.File.WriteAllText(FullName, UnsavedText)
+            UnsavedText = Nothing
         End Sub
     End Class
 
