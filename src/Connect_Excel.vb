@@ -113,7 +113,10 @@ Friend Class Connect_Excel
             ' returns True.
             If Not selectedProcessFile Is Nothing Then
 
-442:            webserviceExcel.newDocumentToProcessFile(objExcelApplication.ActiveWorkbook, selectedProcessFile)
+442:            If Not webserviceExcel.newDocumentToProcessFile(objExcelApplication.ActiveWorkbook, selectedProcessFile) Then
+                    connectMain.showFrmProp()
+                    Return False
+                End If
             End If
 
             Return True

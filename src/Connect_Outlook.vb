@@ -354,7 +354,10 @@ errorLabel:
                 ' still returned.
                 tmpVorgangsID = connectMain.selectProcess()
                 If Not tmpVorgangsID Is Nothing Then
-442:                    webserviceOutlook.newDocumentToProcessFile(mailItem, tmpVorgangsID)
+442:                    If Not webserviceOutlook.newDocumentToProcessFile(mailItem, tmpVorgangsID) Then
+                        connectMain.showFrmProp()
+                        Return False
+                    End If
                 End If
                 Return True
             Else

@@ -103,11 +103,13 @@ Friend Class Connect_PowerPoint
 
             '---------------- ADD DOC TO EXISTING PROCESS -----------------------------
             processes = connectMain.selectProcess()
-            ' If no case is selected, nothing is uploaded and the function still returns True. The
-            ' result of newDocumentToProcessFile is not checked, so a failed upload does not
-            ' cancel the click.
+            ' If no case is selected, nothing is uploaded and the function still returns True. A
+            ' failed upload opens the settings and cancels the click, as on the other paths.
             If Not processes Is Nothing Then
-442:            webservicePowerPoint.newDocumentToProcessFile(objPowerPointApplication.ActivePresentation, processes)
+442:            If Not webservicePowerPoint.newDocumentToProcessFile(objPowerPointApplication.ActivePresentation, processes) Then
+                    connectMain.showFrmProp()
+                    Return False
+                End If
             End If
 
             Return True

@@ -94,7 +94,11 @@ Friend Class Connect_Word
 			ht = connectMain.selectProcess
 			If Not ht Is Nothing Then
 442:
-				webserviceWord.newDocumentToProcessFile(objWApplication.ActiveDocument, ht)
+				If webserviceWord.newDocumentToProcessFile(objWApplication.ActiveDocument, ht) = False Then
+					connectMain.showFrmProp()
+					addNewDocumentToProcess = False
+					Exit Function
+				End If
 			End If
 
 			Return True

@@ -1056,19 +1056,22 @@ Class WebService
 
             Dim resp As System.Net.WebResponse
             resp = req.GetResponse()
+            ' Disposing the response closes it and its stream when reading throws as well.
+            Using resp
 
 
-            Dim sr As New System.IO.StreamReader(resp.GetResponseStream(), System.Text.Encoding.UTF8)
+                Dim sr As New System.IO.StreamReader(resp.GetResponseStream(), System.Text.Encoding.UTF8)
 
-            Dim RetString As String
-            RetString = sr.ReadToEnd()
-
-
-            sr.Close()
+                Dim RetString As String
+                RetString = sr.ReadToEnd()
 
 
-            resp.Close()
-            Return RetString
+                sr.Close()
+
+
+                resp.Close()
+                Return RetString
+            End Using
         Catch ex As Exception
             Return ""
         End Try
