@@ -235,17 +235,17 @@ Module DoRISSettings
         Dim fields() As String
         Dim IDs As String = ""
         Dim bezeichnungen As String = ""
-        Dim oldBezeichnung As String
+        Dim elementName As String
         Dim elementids As String
-        Dim elementDefaults As String
-        Dim elementIContained As String
+        Dim elementFunctionRefIds As String
+        Dim elementUserRefIds As String
         Dim eachElementId() As String
         Dim elementValues As String
         Dim eachElementValue() As String
         Dim eachElementUserRefId() As String
         Dim eachElementFunctionRefId() As String
-        Dim oldElementValue As String
-        Dim oldElementId As String
+        Dim elementUserRefId As String
+        Dim elementFunctionRefId As String
         Dim col As New Collection
         Dim newURI As String
 
@@ -280,21 +280,21 @@ Module DoRISSettings
 
         elementids = ""
         elementValues = ""
-        elementIContained = ""
-        elementDefaults = ""
+        elementUserRefIds = ""
+        elementFunctionRefIds = ""
         For i As Integer = 0 To eachElementRes.Length - 1
             elementids &= "," & eachElementRes(i)
             i += 1
             elementValues &= ";" & eachElementRes(i)
             i += 1
-            elementIContained &= "," & eachElementRes(i)
+            elementUserRefIds &= "," & eachElementRes(i)
             i += 1
-            elementDefaults &= "," & eachElementRes(i)
+            elementFunctionRefIds &= "," & eachElementRes(i)
         Next
         elementids = elementids.Substring(1)
         elementValues = elementValues.Substring(1)
-        elementIContained = elementIContained.Substring(1)
-        elementDefaults = elementDefaults.Substring(1)
+        elementUserRefIds = elementUserRefIds.Substring(1)
+        elementFunctionRefIds = elementFunctionRefIds.Substring(1)
 
         wfRow = ""
         wfCaption = ""
@@ -302,37 +302,37 @@ Module DoRISSettings
         wfSize = ""
         eachElementId = elementids.Split(",")
         eachElementValue = elementValues.Split(";")
-        eachElementUserRefId = elementIContained.Split(",")
-        eachElementFunctionRefId = elementDefaults.Split(",")
+        eachElementUserRefId = elementUserRefIds.Split(",")
+        eachElementFunctionRefId = elementFunctionRefIds.Split(",")
         For i As Integer = 0 To eachElementId.Length - 1
-            oldElementValue = eachElementUserRefId(i)
-            oldElementId = eachElementFunctionRefId(i)
-            oldBezeichnung = col(eachElementId(i)).ToString.ToUpper
-            If oldBezeichnung = "ROW" Then
-                If oldElementValue = userRefId Then
+            elementUserRefId = eachElementUserRefId(i)
+            elementFunctionRefId = eachElementFunctionRefId(i)
+            elementName = col(eachElementId(i)).ToString.ToUpper
+            If elementName = "ROW" Then
+                If elementUserRefId = userRefId Then
                     wfRow = eachElementValue(i)
                 Else
                     If wfRow = "" Then wfRow = eachElementValue(i)
                 End If
-            ElseIf oldBezeichnung = "CAPTION" Then
-                If oldElementValue = userRefId Then
+            ElseIf elementName = "CAPTION" Then
+                If elementUserRefId = userRefId Then
                     wfCaption = eachElementValue(i)
                 Else
                     If wfCaption = "" Then wfCaption = eachElementValue(i)
                 End If
-            ElseIf oldBezeichnung = "ORDER" Then
-                If oldElementValue = userRefId Then
+            ElseIf elementName = "ORDER" Then
+                If elementUserRefId = userRefId Then
                     wfOrder = eachElementValue(i)
                 Else
                     If wfOrder = "" Then wfOrder = eachElementValue(i)
                 End If
-            ElseIf oldBezeichnung = "SIZE" Then
-                If oldElementValue = userRefId Then
+            ElseIf elementName = "SIZE" Then
+                If elementUserRefId = userRefId Then
                     wfSize = eachElementValue(i)
                 Else
                     If wfSize = "" Then wfSize = eachElementValue(i)
                 End If
-            ElseIf oldBezeichnung = "CAPTION_EN" Then
+            ElseIf elementName = "CAPTION_EN" Then
             End If
         Next
 

@@ -50,8 +50,8 @@ Class WebService
         For I As Integer = 0 To deputationOdb.Length - 1
             If deputationOdb(I).Length > 0 Then
                 If Not deputies.Contains(deputationOdb(I)) Then
-                    Dim NextdepuabtQuery As String = "SELECT * FROM users WHERE id:" & deputationOdb(I) & ";"
-                    Dim result() As String = WebClientProxy.getQueryResult(Me.User, Me.Pass, NextdepuabtQuery, nextDeputeFieldNames, 0, 250)
+                    Dim nextDeputeQuery As String = "SELECT * FROM users WHERE id:" & deputationOdb(I) & ";"
+                    Dim result() As String = WebClientProxy.getQueryResult(Me.User, Me.Pass, nextDeputeQuery, nextDeputeFieldNames, 0, 250)
                     deputationFilter.Append("," & result(0))
                     deputies.Add(result(0), deputationOdb(I))
                     deputiesNames.Add(deputationOdb(I), result(0))
@@ -880,11 +880,11 @@ Class WebService
             Return False
         End If
         WebClientProxy.Url = getURLSOAP(Me.RootURL) & "services/SOAP1"
-        Dim chacaDbVersionQuery(3) As String
+        Dim dbVersionQuery(3) As String
 
-        chacaDbVersionQuery(0) = "select version();"
-        chacaDbVersionQuery(1) = "Select @@version As version"
-        chacaDbVersionQuery(2) = "SELECT * FROM product_component_version"
+        dbVersionQuery(0) = "select version();"
+        dbVersionQuery(1) = "Select @@version As version"
+        dbVersionQuery(2) = "SELECT * FROM product_component_version"
 
 
         Dim returnField(0) As String
@@ -897,9 +897,9 @@ Class WebService
         For I As Integer = 0 To 2
             Try
                 If I = 2 Then
-                    AllResults = WebClientProxy.getJDBCQueryResult(Me.User, Me.Pass, chacaDbVersionQuery(I), returnFieldOracle, 0, 10)
+                    AllResults = WebClientProxy.getJDBCQueryResult(Me.User, Me.Pass, dbVersionQuery(I), returnFieldOracle, 0, 10)
                 Else
-                    AllResults = WebClientProxy.getJDBCQueryResult(Me.User, Me.Pass, chacaDbVersionQuery(I), returnField, 0, 1)
+                    AllResults = WebClientProxy.getJDBCQueryResult(Me.User, Me.Pass, dbVersionQuery(I), returnField, 0, 1)
                 End If
 
                 If Trim(AllResults(0)).Length > 0 Then
