@@ -144,12 +144,12 @@ Friend Class Connect_Excel
             ' of being added again.
             If newDocumentButton Is Nothing Then
 
-                Dim sb As CommandBarControl
+                Dim ctlTmp As CommandBarControl
 
-                sb = Nothing
+                ctlTmp = Nothing
                 Try
 673:                newDocumentButton = standardBar.Controls.Add(MsoControlType.msoControlButton)
-                    sb = newDocumentButton
+                    ctlTmp = newDocumentButton
                     ' Lets pending window messages run between the COM calls on the new control.
                     Application.DoEvents()
 674:                newDocumentButton.Caption = newDocumentCaption
@@ -170,8 +170,8 @@ Friend Class Connect_Excel
 
                     MsgBox("Fehler in Zeile " & Erl() & ": " & e.Message & vbCrLf, MsgBoxStyle.Information, header)
 
-                    If sb IsNot Nothing Then
-                        standardBar.Controls(sb.Index).Delete()
+                    If ctlTmp IsNot Nothing Then
+                        standardBar.Controls(ctlTmp.Index).Delete()
                         newDocumentButton = Nothing
                     End If
                 End Try
@@ -183,12 +183,12 @@ Friend Class Connect_Excel
             newProcessFileButton = standardBar.FindControl(, , "DorisNewProcess")
             If newProcessFileButton Is Nothing Then
 
-                Dim sb As CommandBarControl
+                Dim ctlTmp As CommandBarControl
 
-                sb = Nothing
+                ctlTmp = Nothing
                 Try
 693:                newProcessFileButton = standardBar.Controls.Add(MsoControlType.msoControlButton)
-                    sb = newProcessFileButton
+                    ctlTmp = newProcessFileButton
 694:                newProcessFileButton.Caption = newProcessCaption
 695:                newProcessFileButton.TooltipText = newProcessToolTip
 696:                newProcessFileButton.Enabled = True
@@ -201,8 +201,8 @@ Friend Class Connect_Excel
 
                     MsgBox("Fehler in Zeile " & Erl() & ": " & e.Message & vbCrLf, MsgBoxStyle.Information, header)
 
-                    If Not sb Is Nothing Then
-                        standardBar.Controls(sb.Index).Delete()
+                    If Not ctlTmp Is Nothing Then
+                        standardBar.Controls(ctlTmp.Index).Delete()
                         newProcessFileButton = Nothing
                     End If
                 End Try
@@ -211,12 +211,12 @@ Friend Class Connect_Excel
             addProcessFileButton = standardBar.FindControl(, , "DorisAddProcess")
             If addProcessFileButton Is Nothing Then
 
-                Dim sb As CommandBarControl
+                Dim ctlTmp As CommandBarControl
 
-                sb = Nothing
+                ctlTmp = Nothing
                 Try
 710:                addProcessFileButton = standardBar.Controls.Add(MsoControlType.msoControlButton)
-                    sb = addProcessFileButton
+                    ctlTmp = addProcessFileButton
 714:                addProcessFileButton.Caption = addProcessCaption
 715:                addProcessFileButton.TooltipText = addProcessToolTip
 716:                addProcessFileButton.Enabled = True
@@ -229,8 +229,8 @@ Friend Class Connect_Excel
 
                     MsgBox("Fehler in Zeile " & Erl() & ": " & e.Message & vbCrLf, MsgBoxStyle.Information, header)
 
-                    If Not sb Is Nothing Then
-                        standardBar.Controls(sb.Index).Delete()
+                    If Not ctlTmp Is Nothing Then
+                        standardBar.Controls(ctlTmp.Index).Delete()
                         addProcessFileButton = Nothing
                     End If
 

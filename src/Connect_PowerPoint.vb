@@ -129,15 +129,15 @@ Friend Class Connect_PowerPoint
     ''' case of "DoRIS" versus "Doris".
     ''' </summary>
     Friend Sub addButtons(ByVal standardBar As Core.CommandBar) Implements Connect_Interface.addButtons
-        Dim staticCommandBar As Core.CommandBarControl
+        Dim ctlTmp As Core.CommandBarControl
         Try
 650:        newDocumentButton = standardBar.FindControl(, , "DoRISNewDocument")
             'wenn vorhanden nicht der neue anzeigen
             If newDocumentButton Is Nothing Then
-                staticCommandBar = Nothing
+                ctlTmp = Nothing
                 Try
 673:                newDocumentButton = standardBar.Controls.Add(Core.MsoControlType.msoControlButton)
-                    staticCommandBar = newDocumentButton
+                    ctlTmp = newDocumentButton
                     ' Application.DoEvents lets pending window messages run between the COM
                     ' property calls on the new control.
                     Application.DoEvents()
@@ -157,8 +157,8 @@ Friend Class Connect_PowerPoint
                     newDocumentButton.FaceId = faceIdNewDoc
                 Catch excep As Exception
                     MsgBox("Fehler in Zeile " & Erl() & ": " & excep.Message & vbNewLine, MsgBoxStyle.Information, header)
-                    If Not staticCommandBar Is Nothing Then
-                        standardBar.Controls(staticCommandBar.Index).Delete()
+                    If Not ctlTmp Is Nothing Then
+                        standardBar.Controls(ctlTmp.Index).Delete()
                         newDocumentButton = Nothing
                     End If
                 End Try
@@ -167,10 +167,10 @@ Friend Class Connect_PowerPoint
             newProcessFileButton = standardBar.FindControl(, , "DorisNewProcess")
             'wenn vorhanden nicht der neue anzeigen
             If newProcessFileButton Is Nothing Then
-                staticCommandBar = Nothing
+                ctlTmp = Nothing
                 Try
 693:                newProcessFileButton = standardBar.Controls.Add(Core.MsoControlType.msoControlButton)
-                    staticCommandBar = newProcessFileButton
+                    ctlTmp = newProcessFileButton
 694:                newProcessFileButton.Caption = newProcessCaption
 695:                newProcessFileButton.TooltipText = newProcessToolTip
 696:                newProcessFileButton.Enabled = True
@@ -180,8 +180,8 @@ Friend Class Connect_PowerPoint
 703:                newProcessFileButton.Tag = "DorisNewProcess"
                 Catch excep As Exception
                     MsgBox("Fehler in Zeile " & Erl() & ": " & excep.Message & vbNewLine, MsgBoxStyle.Information, header)
-                    If Not staticCommandBar Is Nothing Then
-                        standardBar.Controls(staticCommandBar.Index).Delete()
+                    If Not ctlTmp Is Nothing Then
+                        standardBar.Controls(ctlTmp.Index).Delete()
                         newProcessFileButton = Nothing
                     End If
                 End Try
@@ -190,10 +190,10 @@ Friend Class Connect_PowerPoint
             addProcessFileButton = standardBar.FindControl(, , "DorisAddProcess")
             'wenn vorhanden nicht der neue anzeigen
             If addProcessFileButton Is Nothing Then
-                staticCommandBar = Nothing
+                ctlTmp = Nothing
                 Try
 710:                addProcessFileButton = standardBar.Controls.Add(Core.MsoControlType.msoControlButton)
-                    staticCommandBar = addProcessFileButton
+                    ctlTmp = addProcessFileButton
 714:                addProcessFileButton.Caption = addProcessCaption
 715:                addProcessFileButton.TooltipText = addProcessToolTip
 716:                addProcessFileButton.Enabled = True
@@ -203,8 +203,8 @@ Friend Class Connect_PowerPoint
 723:                addProcessFileButton.Tag = "DorisAddProcess"
                 Catch excep As Exception
                     MsgBox("Fehler in Zeile " & Erl() & ": " & excep.Message & vbNewLine, MsgBoxStyle.Information, header)
-                    If Not staticCommandBar Is Nothing Then
-                        standardBar.Controls(staticCommandBar.Index).Delete()
+                    If Not ctlTmp Is Nothing Then
+                        standardBar.Controls(ctlTmp.Index).Delete()
                         addProcessFileButton = Nothing
                     End If
                 End Try

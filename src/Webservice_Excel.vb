@@ -213,7 +213,7 @@
 810:        ws.setPass(DoRISSettings.DecPwd)
 811:        ws.RootURL = DoRISSettings.Url
 
-            Dim propertiDataWord As New Hashtable
+            Dim propertiData As New Hashtable
             Dim dotIdx As Integer
             dotIdx = activeDocument.Name.LastIndexOf(".")
             If dotIdx > -1 Then
@@ -221,14 +221,14 @@
             Else
                 dokinh = activeDocument.Name
             End If
-918:        propertiDataWord.Add("DOKINH", dokinh)
-940:        propertiDataWord.Add("GUID", guidDocument)
-            propertiDataWord.Add("FREIANID", DoRISSettings.UserName)
-            propertiDataWord.Add("FREIANNA", DoRISSettings.UserLongName)
-            propertiDataWord.Add("FREIDID", guid)
-            propertiDataWord.Add("FREIDNAM", "Vorgang")
-            propertiDataWord.Add("ACCESS", DoRISSettings.UserName)
-            propertiDataWord.Add("URHEBNAM", DoRISSettings.UserLongName)
+918:        propertiData.Add("DOKINH", dokinh)
+940:        propertiData.Add("GUID", guidDocument)
+            propertiData.Add("FREIANID", DoRISSettings.UserName)
+            propertiData.Add("FREIANNA", DoRISSettings.UserLongName)
+            propertiData.Add("FREIDID", guid)
+            propertiData.Add("FREIDNAM", "Vorgang")
+            propertiData.Add("ACCESS", DoRISSettings.UserName)
+            propertiData.Add("URHEBNAM", DoRISSettings.UserLongName)
 
 
             Try
@@ -243,7 +243,7 @@
 37:         tmpFileName = System.IO.Path.GetTempPath & activeDocument.Name
             FileCopy(activeDocument.FullName, tmpFileName)
             Dim retdoc As String
-949:        retdoc = ws.addNewDocumentToProcessFileHidden(webBrowserMain, propertiDataWord, tmpFileName)
+949:        retdoc = ws.addNewDocumentToProcessFileHidden(webBrowserMain, propertiData, tmpFileName)
 950:        Cursor.Current = Cursors.Default
             ' A numeric reply is taken as the ID and passed to createNewProcessFile. A non-empty
             ' non-numeric reply is error text. An empty reply continues with an empty ID.

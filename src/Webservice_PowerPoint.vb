@@ -302,19 +302,19 @@ Friend Class Webservice_PowerPoint
             FileCopy(activeDocument.FullName, tmpFileName)
 
             'Hochladen des Dokuments an erster Stelle:
-949:        Dim KeineVorlageAlsFangvorlage As String = ws.addNewDocumentToProcessFileHidden(webBrowserMain, values, tmpFileName)
+949:        Dim retval As String = ws.addNewDocumentToProcessFileHidden(webBrowserMain, values, tmpFileName)
 950:        Cursor.Current = Cursors.Default
 
             ' The hidden upload returns a numeric id on success, kept as VERFUEGID for the new
             ' case file; any other non-empty text is the server's error message. An empty result
             ' is neither, so the case file is still created with VERFUEGID left as "".
-            If IsNumeric(KeineVorlageAlsFangvorlage) Then
-                VERFUEGID = KeineVorlageAlsFangvorlage
-                KeineVorlageAlsFangvorlage = ""
+            If IsNumeric(retval) Then
+                VERFUEGID = retval
+                retval = ""
             Else
-                If Len(KeineVorlageAlsFangvorlage) > 0 Then
+                If Len(retval) > 0 Then
 952:                Dim myAnswer1 As Integer
-953:                myAnswer1 = MsgBox("Die Verbindung zum Server ist fehlerhaft! Bitte überprüfen Sie Ihre Einstellungen!" & vbCrLf & vbCrLf & "Technische Fehlermeldung: " & vbCrLf & KeineVorlageAlsFangvorlage, vbCritical, header)
+953:                myAnswer1 = MsgBox("Die Verbindung zum Server ist fehlerhaft! Bitte überprüfen Sie Ihre Einstellungen!" & vbCrLf & vbCrLf & "Technische Fehlermeldung: " & vbCrLf & retval, vbCritical, header)
                     Return False
                 End If
             End If
@@ -335,15 +335,15 @@ Friend Class Webservice_PowerPoint
             valuesWV.Add("ERFAM", Now.ToString("dd.MM.yyyy"))
 
             '  neues aktenstück suchen'
-860:        KeineVorlageAlsFangvorlage = ws.createNewProcessFile(webBrowserMain, valuesWV, Wvorlage, FreiGUID, VERFUEGID)
+860:        retval = ws.createNewProcessFile(webBrowserMain, valuesWV, Wvorlage, FreiGUID, VERFUEGID)
 
             ' This result must also be numeric. Any other text, including empty, is shown to the
             ' user and the function returns False.
-            If IsNumeric(KeineVorlageAlsFangvorlage) Then
-                VERFUEGID = KeineVorlageAlsFangvorlage
-                KeineVorlageAlsFangvorlage = ""
+            If IsNumeric(retval) Then
+                VERFUEGID = retval
+                retval = ""
             Else
-                MsgBox(KeineVorlageAlsFangvorlage, vbInformation, mainModul.header)
+                MsgBox(retval, vbInformation, mainModul.header)
                 Return False
             End If
             Return True
