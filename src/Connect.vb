@@ -520,8 +520,7 @@ Public Class Connect
     ''' </summary>
     Private Function getApplicName(ByVal application As Object) As String
         Try
-            Dim appNC As String = application.Application.name
-            Return appNC
+            Return application.Application.name
         Catch ex As System.Exception
             Return application.name
         End Try

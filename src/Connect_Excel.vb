@@ -268,8 +268,6 @@ Friend Class Connect_Excel
     Private Sub killButton(ByVal standardBar As office.CommandBar, ByVal button As office.CommandBarButton)
 
         If Not button Is Nothing Then
-            Dim tag As String
-            tag = button.Tag
             standardBar.Controls(button.Index).Delete()
             Application.DoEvents()
             button = Nothing

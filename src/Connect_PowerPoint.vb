@@ -237,7 +237,6 @@ Friend Class Connect_PowerPoint
 
     Private Sub killButton(ByVal standardBar As Core.CommandBar, ByVal button As Core.CommandBarButton)
         If Not button Is Nothing Then
-            Dim idTag As String = button.Tag()
             standardBar.Controls(button.Index).Delete()
             Application.DoEvents()
             ' button is passed ByVal, so this clears only the local copy. The class field keeps

@@ -226,7 +226,7 @@ Friend Class Connect_Word
 
 	Friend Sub init(ByVal application As Object) Implements Connect_Interface.init
 		Me.webserviceWord = New Webservice_Word
-		Me.objWApplication = CType(application, Microsoft.Office.Interop.Word.Application)
+		Me.objWApplication = application
 		header = "DoRIS MS Word Add-In " & getVersion()
 		newDocumentCaption = "Neues DoRIS Schriftstück"
 		newDocumentToolTip = "Neues DoRIS Schriftstück"
@@ -239,7 +239,6 @@ Friend Class Connect_Word
 
 	Private Sub killButton(ByVal standardBar As Microsoft.Office.Core.CommandBar, ByVal button As Microsoft.Office.Core.CommandBarButton)
 		If Not (button Is Nothing) Then
-			Dim DoRISmsg As String = button.Tag
 			standardBar.Controls(button.Index).Delete()
 			System.Windows.Forms.Application.DoEvents()
 			button = Nothing

@@ -731,7 +731,6 @@ Class WebService
 
     Friend Function createNewDocument(ByVal WebBrowser1 As System.Windows.Forms.WebBrowser, ByVal DocValues As Hashtable, ByVal WFvalues As Hashtable, ByVal FileName As String) As String()
         Dim WebClientProxy As DoRISOutlookAddIn.SOAP1.SOAP1Service = getSOAP1Client()
-        Dim rowAndGuid As String = ""
         Dim FileContents() As Byte
         Dim returnArray(1) As String
         Dim I As Integer
@@ -848,7 +847,6 @@ Class WebService
                 End If
                 returnArray(0) = rownumberString
                 'nach Doris Web Client wechseln
-                rowAndGuid = NewGuid
                 Dim sb As New System.Text.StringBuilder
 
                 Dim link As String = getURLSOAP(Me.RootURL)

@@ -114,8 +114,8 @@ Friend Class Webservice_PowerPoint
 49:         Dim msg As String = ws.addNewDocumentBrowser(webBrowserMain, values, tmpFileName)
 50:         Cursor.Current = Cursors.Default
 51:         If Len(msg) > 0 Then
-52:             Dim myAnswer As Integer
-53:             myAnswer = MsgBox("Die Verbindung zum Server ist fehlerhaft! Bitte überprüfen Sie Ihre Einstellungen!" & vbCrLf & vbCrLf & "Technische Fehlermeldung: " & vbCrLf & msg, vbCritical, header)
+52:
+53:             MsgBox("Die Verbindung zum Server ist fehlerhaft! Bitte überprüfen Sie Ihre Einstellungen!" & vbCrLf & vbCrLf & "Technische Fehlermeldung: " & vbCrLf & msg, vbCritical, header)
                 ' Only a non-empty message from the server gives False. The unsaved case and a
                 ' caught exception both end with True.
                 Return False
@@ -203,8 +203,8 @@ Friend Class Webservice_PowerPoint
 949:        Dim msg As String = ws.addNewDocumentToProcessFile(webBrowserMain, values, tmpFileName, WFvalues)
 950:        Cursor.Current = Cursors.Default
 951:        If Len(msg) > 0 Then
-952:            Dim myAnswer As Integer
-953:            myAnswer = MsgBox("Die Verbindung zum Server ist fehlerhaft! Bitte überprüfen Sie Ihre Einstellungen!" & vbCrLf & vbCrLf & "Technische Fehlermeldung: " & vbCrLf & msg, vbCritical, header)
+952:
+953:            MsgBox("Die Verbindung zum Server ist fehlerhaft! Bitte überprüfen Sie Ihre Einstellungen!" & vbCrLf & vbCrLf & "Technische Fehlermeldung: " & vbCrLf & msg, vbCritical, header)
                 Return False
             End If
             Return True
@@ -227,7 +227,6 @@ Friend Class Webservice_PowerPoint
         Dim ws As New WebService
         Dim i As Integer
         Dim values As Collections.Hashtable, valuesWV As New Collections.Hashtable
-        Dim myAnswer As Integer
         ' Both GUIDs are fresh on every call. Wvorlage goes into FREIDID of both the document
         ' header and the case-file header, linking the two. FreiGUID is the document's GUID and is
         ' passed on to createNewProcessFile.
@@ -313,8 +312,8 @@ Friend Class Webservice_PowerPoint
                 retval = ""
             Else
                 If Len(retval) > 0 Then
-952:                Dim myAnswer1 As Integer
-953:                myAnswer1 = MsgBox("Die Verbindung zum Server ist fehlerhaft! Bitte überprüfen Sie Ihre Einstellungen!" & vbCrLf & vbCrLf & "Technische Fehlermeldung: " & vbCrLf & retval, vbCritical, header)
+952:
+953:                MsgBox("Die Verbindung zum Server ist fehlerhaft! Bitte überprüfen Sie Ihre Einstellungen!" & vbCrLf & vbCrLf & "Technische Fehlermeldung: " & vbCrLf & retval, vbCritical, header)
                     Return False
                 End If
             End If
